@@ -61,11 +61,10 @@ Public Class frmVnesCasoviPoedinecno
     Private Sub PopolniSifrarnikVraboteni()
 
         Call SifrarnikVraboteni()
-        ' DataSource is assigned before the members, which fires SelectedValueChanged early (see
-        ' the handler below).
-        cmbVraboten.DataSource = dsVraboteni.Tables(0)
+        ' The members are set before DataSource, so SelectedValueChanged brings the first key.
         cmbVraboten.DisplayMember = "ImePrezime"
         cmbVraboten.ValueMember = "vrabKluc"
+        cmbVraboten.DataSource = dsVraboteni.Tables(0)
     End Sub
     Private Sub cmbVraboteni_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbVraboten.KeyDown
         ' This is set on every key press so the lookup form knows which combo box to fill.
@@ -82,8 +81,7 @@ Public Class frmVnesCasoviPoedinecno
     End Sub
     Private Sub cmbVraboten_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbVraboten.SelectedValueChanged
         Try
-            ' While DataSource is being bound and before ValueMember is set, SelectedValue can be
-            ' a DataRowView. The conversion then throws and is ignored.
+            ' A failing conversion of SelectedValue is ignored.
             txtVraboten.Text = cmbVraboten.SelectedValue
         Catch ex As Exception
         End Try
@@ -103,9 +101,9 @@ Public Class frmVnesCasoviPoedinecno
     Private Sub PopolniSifrarnikNacin()
 
         Call SifrarnikNacinNaPresmetka()
-        cmbVidCasovi.DataSource = dsNacinNaPresmetka.Tables(0)
         cmbVidCasovi.DisplayMember = "nacOpis"
         cmbVidCasovi.ValueMember = "nacKluc"
+        cmbVidCasovi.DataSource = dsNacinNaPresmetka.Tables(0)
     End Sub
     Private Sub cmbVidCasovi_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbVidCasovi.KeyDown
         ComboBoxPrenos = cmbVidCasovi
@@ -136,9 +134,9 @@ Public Class frmVnesCasoviPoedinecno
     Private Sub PresmetajDenovi()
 
         ' DateTimePicker.Value carries the time of day as well as the date. The comparisons below
-        ' use the full values.
-        DataOd = txtOd.Value
-        DataDo = txtDo.Value
+        ' use the dates alone.
+        DataOd = txtOd.Value.Date
+        DataDo = txtDo.Value.Date
         Dim PomDataOd As Date = Format("01" & "-" & DataOd.Month & "-" & DataOd.Year)
         ' These are form fields shared with PripremiPrint, so they are reset on every run.
         VkupnoDenovi = 0
@@ -157,14 +155,14 @@ Public Class frmVnesCasoviPoedinecno
         If DataOd < DataDo Then
             ' This is an inclusive count. For example, the 1st to the 5th gives 4 + 1 = 5.
             VkupnoDenovi = DateDiff(DateInterval.Day, DataOd, DataDo, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-            ' The upper bound is DataDo plus one day, the same bound BroiPraznici uses.
-            While DataOd <= DateAdd(DateInterval.Day, 1, DataDo)
+            ' The upper bound is DataDo, the same bound BroiPraznici uses.
+            While DataOd <= DataDo
                 ' ProveriPraznici reads the form field DataOd, which this loop advances, so it
-                ' checks the current day. The test that follows compares txtVidCasovi.Text with
-                ' "21" and "24" as strings, not as numbers.
+                ' checks the current day. The test that follows compares the kind with 21 and 24
+                ' as numbers.
                 ProveriPraznici() ' ako vo toj den ima praznik
                 ' tuka proveruvam ako e praznik bez razlika deka li vraboteniot raboti tie denovi se kalkulira kako da ne rabotel
-                If txtVidCasovi.Text >= CStr(21) And txtVidCasovi.Text <= CStr(24) And ImaPraznik = 1 Then
+                If CDbl(txtVidCasovi.Text) >= 21 And CDbl(txtVidCasovi.Text) <= 24 And ImaPraznik >= 1 Then
                 Else
                     ' This is reached unless a leave kind falls on a holiday, which writes no row
                     ' at all. Saturdays and Sundays still get a row, with 0 hours, but are not
@@ -245,7 +243,7 @@ Public Class frmVnesCasoviPoedinecno
 
             ProveriPraznici() ' ako vo toj den ima praznik
             ' tuka proveruvam ako e praznik bez razlika deka li vraboteniot raboti tie denovi se kalkulira kako da ne rabotel
-            If txtVidCasovi.Text >= CStr(21) And txtVidCasovi.Text <= CStr(24) And ImaPraznik = 1 Then
+            If CDbl(txtVidCasovi.Text) >= 21 And CDbl(txtVidCasovi.Text) <= 24 And ImaPraznik >= 1 Then
             Else
                 If DataOd.DayOfWeek = DayOfWeek.Sunday Or DataOd.DayOfWeek = DayOfWeek.Saturday Then
                     RabotniDenovi = RabotniDenovi + 0
@@ -318,7 +316,7 @@ Public Class frmVnesCasoviPoedinecno
         txtBrojSaati.Text = RabotniCasovi
     End Sub
     ''' <summary>
-    ''' This counts dNerabotni rows from txtOd up to and including the day after txtDo. The count is
+    ''' This counts dNerabotni rows from txtOd up to and including txtDo. The count is
     ''' only displayed and is not used in the totals. Local dates are used so that the field DataOd
     ''' is left untouched.
     ''' </summary>
@@ -332,7 +330,7 @@ Public Class frmVnesCasoviPoedinecno
         Dim Reader As SqlDataReader
         Konekcija.ConnectionString = KonekcijaGlavna
         Dim Upit As String = "SELECT COUNT(nerKluc) FROM dNerabotni WHERE nerData >=  '" _
-        + (Format(DataOd, "MM/dd/yyyy")) + "' AND nerData <=  '" + (Format(DateAdd(DateInterval.Day, 1, DataDo), "MM/dd/yyyy")) + "' "
+        + (Format(DataOd, "MM/dd/yyyy")) + "' AND nerData <=  '" + (Format(DataDo, "MM/dd/yyyy")) + "' "
         Komanda.CommandText = Upit
         Komanda.Connection = Konekcija
         Konekcija.Open()
@@ -418,7 +416,7 @@ Public Class frmVnesCasoviPoedinecno
             While Reader.Read
                 Try
                     ' ImaPraznik holds the number of matching rows, and the caller tests for
-                    ' exactly 1.
+                    ' one or more.
                     ImaPraznik = Reader.GetValue(0)
                 Catch ex As Exception
                     ImaPraznik = 0

@@ -1,6 +1,8 @@
 Imports System.Data.SqlClient
 Imports System.Threading
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Runs the program's forms as the program does, on one UI thread (My.Forms keeps its forms per
 ' thread), answers its message boxes, and reads the database through the program's own connection.
 Module Pomos

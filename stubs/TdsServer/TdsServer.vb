@@ -189,10 +189,13 @@ Module TdsServer
     Private Sub WriteResult(ByVal w As BinaryWriter, ByVal reader As NpgsqlDataReader, ByVal sql As String, ByVal token As Byte)
         w.Write(CByte(&H81))
         w.Write(CUShort(reader.FieldCount))
+        ' The schema's types and COUNT's bigint keep their type; PostgreSQL's date comes as DateOnly.
+        Dim kinds(reader.FieldCount - 1) As TypeCode
         For i As Integer = 0 To reader.FieldCount - 1
+            kinds(i) = If(reader.GetFieldType(i) Is GetType(DateOnly), TypeCode.DateTime, Type.GetTypeCode(reader.GetFieldType(i)))
             w.Write(0)
             w.Write(CUShort(1)) ' nullable
-            Select Case Type.GetTypeCode(reader.GetFieldType(i))
+            Select Case kinds(i)
                 Case TypeCode.Int32 : w.Write(New Byte() {&H26, 4})
                 Case TypeCode.Int64 : w.Write(New Byte() {&H26, 8})
                 Case TypeCode.Double : w.Write(New Byte() {&H6D, 8})
@@ -210,8 +213,8 @@ Module TdsServer
         While reader.Read()
             w.Write(CByte(&HD1))
             For i As Integer = 0 To reader.FieldCount - 1
-                Dim value As Object = reader.GetValue(i)
-                Select Case Type.GetTypeCode(reader.GetFieldType(i))
+                Dim value As Object = If(kinds(i) = TypeCode.DateTime And Not reader.IsDBNull(i), reader.GetDateTime(i), reader.GetValue(i))
+                Select Case kinds(i)
                     Case TypeCode.Int32, TypeCode.Int64, TypeCode.Double
                         If IsDBNull(value) Then
                             w.Write(CByte(0))
