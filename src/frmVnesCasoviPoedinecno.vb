@@ -25,7 +25,9 @@ Public Class frmVnesCasoviPoedinecno
     End Sub
     Private Sub frmCasoviPoedinecno_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Enter Then
-            ' KeyPreview is on, so Enter in any control moves focus as Tab does.
+            ' KeyPreview is on, so Enter in any control moves focus as Tab does. The key is handled
+            ' here, so a combo box does not hand it on to the form a second time.
+            e.SuppressKeyPress = True
             SendKeys.Send("{TAB}")
         End If
     End Sub

@@ -7,24 +7,41 @@ Imports System.Threading
 ' thread), answers its message boxes, and reads the database through the program's own connection.
 Module Pomos
 
-    Public Sub NaFormi(ByVal test As Action)
-        Dim greska As Exception = Nothing
-        Dim nit As New Thread(Sub()
-                                  Try
-                                      test()
-                                  Catch ex As Exception
-                                      greska = ex
-                                  Finally
-                                      For Each forma As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                          forma.Dispose()
-                                      Next
-                                  End Try
-                              End Sub)
-        nit.SetApartmentState(ApartmentState.STA)
-        nit.Start()
-        nit.Join()
-        If greska IsNot Nothing Then Throw New Exception(greska.Message, greska)
+    ' The tests run one after another on one UI thread inside a message loop of the program's kind,
+    ' as a person's clicks and keys do; the forms they leave open are closed after each.
+    Private UI As Control
+
+    Public Sub NaFormi(ByVal test As Func(Of Task))
+        If UI Is Nothing Then
+            Dim spremno As New ManualResetEvent(False)
+            Dim nit As New Thread(Sub()
+                                      SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                      UI = New Control
+                                      UI.CreateControl()
+                                      spremno.Set()
+                                      Application.Run()
+                                  End Sub) With {.IsBackground = True}
+            nit.SetApartmentState(ApartmentState.STA)
+            nit.Start()
+            spremno.WaitOne()
+        End If
+        Try
+            CType(UI.Invoke(test), Task).GetAwaiter().GetResult()
+        Finally
+            UI.Invoke(New Action(Sub()
+                                     For Each forma As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                         forma.Dispose()
+                                     Next
+                                 End Sub))
+        End Try
     End Sub
+
+    ' A real key press in the control that has the focus, as a person gives it.
+    Public Async Function Pritisni(ByVal kontrola As Control, ByVal kopce As String) As Task
+        kontrola.Focus()
+        Process.Start("xdotool", "key " & kopce).WaitForExit()
+        Await Task.Delay(500)
+    End Function
 
     ' frmGlavna as the program creates it, and its menu item opening the hours form inside it.
     Public Function OtvoriCasovi() As DorteNex.frmVnesCasoviPoedinecno

@@ -2,7 +2,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub MenuItemOpensTheHoursFormWithTheSampleListsInsideFrmGlavna()
-        NaFormi(Sub()
+        NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     Assert.Same(DorteNex.My.MyProject.Forms.frmGlavna, forma.MdiParent)
                     Assert.True(forma.Visible)
@@ -11,7 +11,7 @@ Public Class StartTests
                     Assert.Equal(6, forma.cmbVidCasovi.Items.Count)
                     Assert.Equal("Редовна работа", forma.cmbVidCasovi.Text)
                     Assert.Equal("8", forma.txtCasovi.Text)
-                End Sub)
+                End Function)
     End Sub
 
 End Class

@@ -16,7 +16,7 @@ Public Class VnesTests
 
     <Fact>
     Public Sub AWeekForTheEmployeeAndKindSelectedOnOpeningWritesARowADay()
-        NaFormi(Sub()
+        NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     forma.txtOd.Value = New Date(2026, 12, 1)
                     forma.txtDo.Value = New Date(2026, 12, 7)
@@ -28,12 +28,12 @@ Public Class VnesTests
                     Assert.Equal(New Date(2026, 12, 7), redovi.Rows(6)("karData"))
                     Assert.Equal({8.0, 8, 8, 8, 0, 0, 8}, redovi.Rows.Cast(Of DataRow)().Select(Function(r) CDbl(r("karCasovi1"))).ToArray())
                     Assert.All(redovi.Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal(1, r("karVidRabota1")))
-                End Sub)
+                End Function)
     End Sub
 
     <Fact>
     Public Sub AHolidayIsWorkedForAWorkKindAndSkippedForALeaveKind()
-        NaFormi(Sub()
+        NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     Assert.Empty(Vnesi(forma, 2, 2, New Date(2026, 12, 4), New Date(2026, 12, 9), DialogResult.None))
                     ProveriVkupno(forma, "6", "4", "32", "1")
@@ -44,12 +44,12 @@ Public Class VnesTests
                     Dim redovi = Citaj("SELECT karData FROM dKarnetka WHERE karKluc = 3 AND karData >= '2026-12-04' AND karData <= '2026-12-10'")
                     Assert.Equal(5, redovi.Rows.Count)
                     Assert.DoesNotContain(New Date(2026, 12, 8), redovi.Rows.Cast(Of DataRow)().Select(Function(r) CDate(r("karData"))))
-                End Sub)
+                End Function)
     End Sub
 
     <Fact>
     Public Sub ASingleDayWritesOneRowThatAnotherKindUpdates()
-        NaFormi(Sub()
+        NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     ' txtOd a second after txtDo, as when both pickers keep the moment they were made.
                     Vnesi(forma, 1, 1, New Date(2026, 12, 10, 9, 0, 1), New Date(2026, 12, 10, 9, 0, 0), DialogResult.None)
@@ -59,17 +59,17 @@ Public Class VnesTests
                     Assert.Equal(1, redovi.Rows.Count)
                     Assert.Equal(2, redovi.Rows(0)("karVidRabota1"))
                     Assert.Equal("Прекувремена работа", redovi.Rows(0)("karOpis1"))
-                End Sub)
+                End Function)
     End Sub
 
     <Fact>
     Public Sub AnEmptyHoursFieldGivesTheMessageAndWritesNothing()
-        NaFormi(Sub()
+        NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     forma.txtCasovi.Text = ""
                     Assert.Equal({"Zenvinor"}, Vnesi(forma, 3, 1, New Date(2026, 12, 11), New Date(2026, 12, 11), DialogResult.OK))
                     Assert.Equal(0, Citaj("SELECT karData FROM dKarnetka WHERE karKluc = 3 AND karData = '2026-12-11'").Rows.Count)
-                End Sub)
+                End Function)
     End Sub
 
 End Class

@@ -1,0 +1,55 @@
+' The hours form's other jobs: the F2 lookups, the leave decision, Enter as Tab, and Izlez.
+Public Class SifrarnikTests
+
+    Private Function Lookupi() As List(Of DorteNex.frmPrikazSifrarnik)
+        Return DorteNex.My.MyProject.Forms.frmGlavna.MdiChildren.OfType(Of DorteNex.frmPrikazSifrarnik).Where(Function(f) f.Visible).ToList()
+    End Function
+
+    <Fact>
+    Public Sub F2InTheEmployeesOpensOneLookupWhoseRowIsChosenByDoubleClick()
+        NaFormi(Async Function()
+                    Dim forma = OtvoriCasovi()
+                    Await Pritisni(forma.cmbVraboten, "F2")
+                    Await Pritisni(forma.cmbVraboten, "F2")
+                    Dim lookup = Assert.Single(Lookupi())
+                    Assert.Equal(3, lookup.DataGridView1.Rows.Count)
+                    lookup.DataGridView1.CurrentCell = lookup.DataGridView1.Rows(2).Cells(1)
+                    lookup.DataGridView1.Rows(2).Cells(1).Selected = True
+                    Dim metod = GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    metod.Invoke(lookup.DataGridView1, {New DataGridViewCellEventArgs(1, 2)})
+                    Application.DoEvents()
+                    Assert.Empty(Lookupi())
+                    Assert.Equal("Горан Николов", forma.cmbVraboten.Text)
+                    Assert.Equal("3", forma.txtVraboten.Text)
+                End Function)
+    End Sub
+
+    <Fact>
+    Public Sub F2InTheKindsOpensTheLookupWhoseRowIsChosenByEnter()
+        NaFormi(Async Function()
+                    Dim forma = OtvoriCasovi()
+                    Await Pritisni(forma.cmbVidCasovi, "F2")
+                    Dim lookup = Assert.Single(Lookupi())
+                    Assert.Equal(6, lookup.DataGridView1.Rows.Count)
+                    lookup.DataGridView1.CurrentCell = lookup.DataGridView1.Rows(2).Cells(0)
+                    Await Pritisni(lookup.DataGridView1, "Return")
+                    Assert.Empty(Lookupi())
+                    Assert.Equal("Годишен одмор", forma.cmbVidCasovi.Text)
+                    Assert.Equal("21", forma.txtVidCasovi.Text)
+                End Function)
+    End Sub
+
+    <Fact>
+    Public Sub EnterMovesToTheNextFieldAndIzlezClosesTheForm()
+        NaFormi(Async Function()
+                    Dim forma = OtvoriCasovi()
+                    Await Pritisni(forma.cmbVraboten, "Return")
+                    Assert.Same(forma.cmbVidCasovi, forma.ActiveControl)
+                    forma.btnIzlez.PerformClick()
+                    Application.DoEvents()
+                    Assert.True(forma.IsDisposed)
+                    Assert.Empty(DorteNex.My.MyProject.Forms.frmGlavna.MdiChildren)
+                End Function)
+    End Sub
+
+End Class
