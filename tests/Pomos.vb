@@ -36,11 +36,15 @@ Module Pomos
         End Try
     End Sub
 
-    ' A real key press in the control that has the focus, as a person gives it.
+    ' Real key presses and clicks, as a person gives them.
+    Public Async Function Xdotool(ByVal naredba As String) As Task
+        Process.Start("xdotool", naredba).WaitForExit()
+        Await Task.Delay(500)
+    End Function
+
     Public Async Function Pritisni(ByVal kontrola As Control, ByVal kopce As String) As Task
         kontrola.Focus()
-        Process.Start("xdotool", "key " & kopce).WaitForExit()
-        Await Task.Delay(500)
+        Await Xdotool("key " & kopce)
     End Function
 
     ' frmGlavna as the program creates it, and its menu item opening the hours form inside it.
