@@ -59,7 +59,8 @@ Module TdsServer
                         Send(stream, Execute(pg, values(0).Value, values.Skip(2).ToList(), True))
                 End Select
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            ' A lost client, or a login or request it can't serve, ends this connection alone.
         Finally
             If pg IsNot Nothing Then pg.Dispose()
             client.Close()
@@ -127,37 +128,17 @@ Module TdsServer
         w.Write(count)
     End Sub
 
-    ' A parameter: its name, status, TYPE_INFO and value; strings are handed on untyped.
+    ' A parameter: its name, status, TYPE_INFO and value. The program's values are all NVARCHAR
+    ' strings, handed on untyped so that PostgreSQL infers the column's type.
     Private Function ReadParameter(ByVal r As BinaryReader) As NpgsqlParameter
         Dim name As String = Encoding.Unicode.GetString(r.ReadBytes(r.ReadByte() * 2))
         r.ReadByte()
         Dim kind As Byte = r.ReadByte()
-        Dim p As New NpgsqlParameter With {.ParameterName = name.TrimStart("@"c)}
-        Select Case kind
-            Case &HE7, &HA7, &HEF, &HAF
-                r.ReadUInt16()
-                r.ReadBytes(5)
-                Dim length As Integer = r.ReadUInt16()
-                p.NpgsqlDbType = NpgsqlDbType.Unknown
-                If length = &HFFFF Then
-                    p.Value = DBNull.Value
-                ElseIf kind = &HE7 Or kind = &HEF Then
-                    p.Value = Encoding.Unicode.GetString(r.ReadBytes(length))
-                Else
-                    p.Value = Encoding.Latin1.GetString(r.ReadBytes(length))
-                End If
-            Case &H26
-                r.ReadByte()
-                Select Case r.ReadByte()
-                    Case 0 : p.Value = DBNull.Value
-                    Case 1 : p.Value = CInt(r.ReadByte())
-                    Case 2 : p.Value = CInt(r.ReadInt16())
-                    Case 4 : p.Value = r.ReadInt32()
-                    Case 8 : p.Value = r.ReadInt64()
-                End Select
-            Case Else
-                Throw New NotSupportedException("parameter type 0x" & Hex(kind))
-        End Select
+        If kind <> &HE7 Then Throw New NotSupportedException("parameter type 0x" & Hex(kind))
+        r.ReadBytes(7)
+        Dim length As Integer = r.ReadUInt16()
+        Dim p As New NpgsqlParameter With {.ParameterName = name.TrimStart("@"c), .NpgsqlDbType = NpgsqlDbType.Unknown}
+        p.Value = If(length = &HFFFF, DBNull.Value, Encoding.Unicode.GetString(r.ReadBytes(length)))
         Return p
     End Function
 
