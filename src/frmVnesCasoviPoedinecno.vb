@@ -32,7 +32,7 @@ Public Class frmVnesCasoviPoedinecno
         End If
     End Sub
     Private Sub btnVnes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVnes.Click
-        If CInt(cmbVraboten.SelectedValue) = 0 Or CInt(cmbVidCasovi.SelectedValue) = 0 Or txtCasovi.Text = "" Then
+        If CInt(cmbVraboten.SelectedValue) = 0 Or CInt(cmbVidCasovi.SelectedValue) = 0 Or txtCasovi.Text = "" Or Not IsNumeric(txtCasovi.Text) Then
             MsgBox("Одберете вработен, вид на работа и внесете број на часови за денот", MsgBoxStyle.Information, "Zenvinor")
             Exit Sub
         Else
@@ -175,8 +175,8 @@ Public Class frmVnesCasoviPoedinecno
                         DenovnaNorma = 0
                     Else
                         RabotniDenovi = RabotniDenovi + 1
-                        ' txtCasovi.Text is converted to Double implicitly, so non-numeric text
-                        ' throws here. For example, five weekdays at 8 hours give 40.
+                        ' txtCasovi.Text is converted to Double implicitly; btnVnes_Click lets only
+                        ' numeric text through. For example, five weekdays at 8 hours give 40.
                         RabotniCasovi = RabotniCasovi + txtCasovi.Text
                         DenovnaNorma = txtCasovi.Text
                     End If
@@ -186,7 +186,8 @@ Public Class frmVnesCasoviPoedinecno
                     Dim Upit As String
                     Dim Update As String
                     ' If the INSERT throws for any reason, the same employee and date are written
-                    ' with an UPDATE keyed on karKluc and karData.
+                    ' with an UPDATE keyed on karKluc and karData. When that finds no row, the
+                    ' INSERT's error is raised again.
                     Try
                         Upit = "INSERT INTO dKarnetka(karKluc, karData, karVidRabota1, karOpis1, karCasovi1, karDelEdinica, karSektor, karRabPozicija, karBoja, karDopolna)" _
                             + " values (@Kluc, @Data, @VidRabota, @Opis, @Casovi, @DelEdinica, @Sektor, @RabPozicija, @Boja, @Dopolna)"
@@ -234,14 +235,16 @@ Public Class frmVnesCasoviPoedinecno
                         Komanda.Parameters.AddWithValue("@Dopolna", TxtDodatno.Text)
                         Komanda.Parameters.AddWithValue("@Kluc", txtVraboten.Text)
                         Komanda.Parameters.AddWithValue("@Data", Format(DataOd, "MM/dd/yyyy"))
-                        Komanda.ExecuteNonQuery()
+                        Dim Izmeneti As Integer = Komanda.ExecuteNonQuery()
                         Konekcija.Close()
+                        If Izmeneti = 0 Then Throw
                     End Try
                 End If
                 DataOd = DateAdd(DateInterval.Day, 1, DataOd)
             End While
 
         ElseIf DataOd = DataDo Then
+            VkupnoDenovi = 1
 
             ProveriPraznici() ' ako vo toj den ima praznik
             ' tuka proveruvam ako e praznik bez razlika deka li vraboteniot raboti tie denovi se kalkulira kako da ne rabotel
@@ -306,8 +309,9 @@ Public Class frmVnesCasoviPoedinecno
                     Komanda.Parameters.AddWithValue("@Dopolna", TxtDodatno.Text)
                     Komanda.Parameters.AddWithValue("@Kluc", txtVraboten.Text)
                     Komanda.Parameters.AddWithValue("@Data", Format(DataOd, "MM/dd/yyyy"))
-                    Komanda.ExecuteNonQuery()
+                    Dim Izmeneti As Integer = Komanda.ExecuteNonQuery()
                     Konekcija.Close()
+                    If Izmeneti = 0 Then Throw
                 End Try
             End If
         End If
@@ -490,15 +494,17 @@ Public Class frmVnesCasoviPoedinecno
         ' The employee is joined with dRabPozicija, so an employee whose position has no matching
         ' row produces no print row. In that case PrintSQL stays this query and Report keeps its
         ' earlier value.
-        Dim VratiPodatoci As String = "SELECT vrabKluc, vrabIme, vrabPrezime, vrabRabPozicija, rpoKluc, rpoIme FROM dVraboteni, dRabPozicija WHERE vrabRabPozicija = rpoKluc AND vrabKluc =" + txtVraboten.Text
+        Dim VratiPodatoci As String = "SELECT vrabKluc, vrabIme, vrabPrezime, vrabRabPozicija, rpoKluc, rpoIme FROM dVraboteni, dRabPozicija WHERE vrabRabPozicija = rpoKluc AND vrabKluc = @Kluc"
         PrintSQL = VratiPodatoci
         Komanda.CommandText = VratiPodatoci
         Komanda.Connection = Konekcija
         adapter = New SqlDataAdapter(VratiPodatoci, Konekcija)
+        adapter.SelectCommand.Parameters.AddWithValue("@Kluc", txtVraboten.Text)
         dataset = New DataSet
         adapter.Fill(dataset, "dVraboteni")
         Konekcija.Open()
         Komanda = New SqlCommand(VratiPodatoci, Konekcija)
+        Komanda.Parameters.AddWithValue("@Kluc", txtVraboten.Text)
         Reader = Komanda.ExecuteReader
         If Reader.HasRows Then
             While Reader.Read
@@ -545,6 +551,8 @@ Public Class frmVnesCasoviPoedinecno
         Dim oCn As New SqlConnection
         oCn.ConnectionString = KonekcijaGlavna
         oDA.SelectCommand = New SqlCommand(PrintSQL, oCn)
+        ' PrintSQL may still be the employee query of PripremiPrint, which takes @Kluc.
+        oDA.SelectCommand.Parameters.AddWithValue("@Kluc", txtVraboten.Text)
         ' The DataSet table takes its name from Tabela, set in PripremiPrint.
         oDA.Fill(oDs, Tabela)
 
@@ -555,7 +563,7 @@ Public Class frmVnesCasoviPoedinecno
         End If
         Dim oRpt As ReportDocument = New ReportDocument
         oRpt.Load(sRptPath)
-        oRpt.DataSourceConnections.Item(0).SetConnection(Server, Baza, "sa", "<db-password>")
+        oRpt.DataSourceConnections.Item(0).SetConnection(Server, Baza, My.Settings.Korisnik, My.Settings.Lozinka)
         oRpt.VerifyDatabase()
         oRpt.SetDataSource(oDs)
         frmPecati.Text = "Прегледи"

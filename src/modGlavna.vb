@@ -1,10 +1,10 @@
 Imports System.Data.SqlClient
 Module modGlavna
 
-    ' The server and database come from My.Settings; the login is the one Pecati hands the report.
+    ' The server, database and login come from My.Settings; Pecati hands the report the same login.
     Public Server As String = My.Settings.Server
     Public Baza As String = My.Settings.Baza
-    Public KonekcijaGlavna As String = "Data Source=" & Server & ";Initial Catalog=" & Baza & ";User ID=sa;Password=<db-password>"
+    Public KonekcijaGlavna As String = "Data Source=" & Server & ";Initial Catalog=" & Baza & ";User ID=" & My.Settings.Korisnik & ";Password=" & My.Settings.Lozinka
 
     ' The combo box that F2 was pressed in, and which list the lookup holds (4 employees, 5 kinds of hours).
     Public ComboBoxPrenos As ComboBox

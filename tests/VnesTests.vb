@@ -53,7 +53,7 @@ Public Class VnesTests
                     Dim forma = OtvoriCasovi()
                     ' txtOd a second after txtDo, as when both pickers keep the moment they were made.
                     Vnesi(forma, 1, 1, New Date(2026, 12, 10, 9, 0, 1), New Date(2026, 12, 10, 9, 0, 0), DialogResult.None)
-                    ProveriVkupno(forma, "0", "1", "8", "0")
+                    ProveriVkupno(forma, "1", "1", "8", "0")
                     Vnesi(forma, 1, 2, New Date(2026, 12, 10), New Date(2026, 12, 10), DialogResult.None)
                     Dim redovi = Citaj("SELECT karVidRabota1, karOpis1, karCasovi1 FROM dKarnetka WHERE karKluc = 1 AND karData = '2026-12-10'")
                     Assert.Equal(1, redovi.Rows.Count)
@@ -63,12 +63,15 @@ Public Class VnesTests
     End Sub
 
     <Fact>
-    Public Sub AnEmptyHoursFieldGivesTheMessageAndWritesNothing()
+    Public Sub AnEmptyOrNonNumericHoursFieldGivesTheMessageAndWritesNothing()
         NaFormi(Async Function()
                     Dim forma = OtvoriCasovi()
                     forma.txtCasovi.Text = ""
                     Assert.Equal({"Zenvinor"}, Vnesi(forma, 3, 1, New Date(2026, 12, 11), New Date(2026, 12, 11), DialogResult.OK))
-                    Assert.Equal(0, Citaj("SELECT karData FROM dKarnetka WHERE karKluc = 3 AND karData = '2026-12-11'").Rows.Count)
+                    ' Saturday to Monday: the weekend's rows would come before the first weekday's hours.
+                    forma.txtCasovi.Text = "осум"
+                    Assert.Equal({"Zenvinor"}, Vnesi(forma, 3, 1, New Date(2026, 12, 12), New Date(2026, 12, 14), DialogResult.OK))
+                    Assert.Equal(0, Citaj("SELECT karData FROM dKarnetka WHERE karKluc = 3 AND karData >= '2026-12-11' AND karData <= '2026-12-14'").Rows.Count)
                 End Function)
     End Sub
 

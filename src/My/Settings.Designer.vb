@@ -34,6 +34,22 @@ Namespace My
                 Return CType(Me("Baza"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("sa")> _
+        Public ReadOnly Property Korisnik() As String
+            Get
+                Return CType(Me("Korisnik"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("<db-password>")> _
+        Public ReadOnly Property Lozinka() As String
+            Get
+                Return CType(Me("Lozinka"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
