@@ -1,4 +1,4 @@
-' The hours form's other jobs: the F2 lookups, the leave decision, Enter as Tab, and Izlez.
+' The hours form's other jobs: the F2 lookups, Enter as Tab, and Izlez.
 Public Class SifrarnikTests
 
     Private Function Lookupi() As List(Of DorteNex.frmPrikazSifrarnik)
