@@ -41,8 +41,7 @@ Public Class frmVnesCasoviPoedinecno
             ' BrisiPrint must empty dPrintSQL before PripremiPrint writes to it; Pecati uses the
             ' PrintSQL, Tabela and Report values that PripremiPrint sets.
             If CDbl(cmbVidCasovi.SelectedValue) >= 21 And CDbl(cmbVidCasovi.SelectedValue) <= 24 Then
-                Dim odgovor As DialogResult = New DialogResult
-                odgovor = MsgBox("Дали сакате да испечатите одлука за ГО", MsgBoxStyle.YesNo, "Pelvovex")
+                Dim odgovor As DialogResult = MsgBox("Дали сакате да испечатите одлука за ГО", MsgBoxStyle.YesNo, "Pelvovex")
                 If odgovor = DialogResult.Yes Then
                     Call PresmetajDenovi()
                     Call BrisiPrint()
@@ -139,7 +138,6 @@ Public Class frmVnesCasoviPoedinecno
         ' use the dates alone.
         DataOd = txtOd.Value.Date
         DataDo = txtDo.Value.Date
-        Dim PomDataOd As Date = Format("01" & "-" & DataOd.Month & "-" & DataOd.Year)
         ' These are form fields shared with PripremiPrint, so they are reset on every run.
         VkupnoDenovi = 0
         RabotniDenovi = 0
@@ -151,7 +149,6 @@ Public Class frmVnesCasoviPoedinecno
         PopolniZaNacin()
         BroiPraznici()
         Dim DenovnaNorma As Double
-        Dim RazlikaVoDenovi As Integer = 0
         ' When DataOd is after DataDo, neither branch runs. Nothing is written and all three
         ' totals show 0.
         If DataOd < DataDo Then
@@ -462,8 +459,6 @@ Public Class frmVnesCasoviPoedinecno
         PopolniZaVraboten()
         PopolniZaNacin()
         BroiPraznici()
-        Dim DenovnaNorma As Double
-        Dim RazlikaVoDenovi As Integer = 0
 
         Dim Rabotno As Integer = 0
         If DataTro.DayOfWeek = DayOfWeek.Sunday Or DataTro.DayOfWeek = DayOfWeek.Saturday Then
@@ -478,11 +473,8 @@ Public Class frmVnesCasoviPoedinecno
         ' not clear the text box.
         Rabotno = txtRabDenovi.Text
         Dim Brojac As Integer = 1
-        Dim Kluc As Integer = 0
         Dim Konekcija As New SqlConnection
-        Dim Konekcija2 As New SqlConnection
         Dim Komanda As New SqlCommand
-        Dim bs As New BindingSource
         Dim adapter As SqlDataAdapter
         Dim dataset As DataSet
         Dim Reader As SqlDataReader
@@ -508,7 +500,6 @@ Public Class frmVnesCasoviPoedinecno
         Reader = Komanda.ExecuteReader
         If Reader.HasRows Then
             While Reader.Read
-                Kluc = Reader.GetValue(0)
                 PomIme = Reader.GetValue(1)
                 PomPrezime = Reader.GetValue(2)
                 PomKomitent = Reader.GetValue(5)
@@ -519,9 +510,7 @@ Public Class frmVnesCasoviPoedinecno
                 ' prtsPrintKluc is always '2', and Brojac numbers the rows from 1.
                 UpitPrint = "INSERT INTO dPrintSQL(prtsPrintKluc, prtsBrojac, prtsTxt2, prtsTxt3, prtsTxt4, prtsBroj2, prtsData1, prtsData2, prtsData3)" _
                  + " values ('2', @Brojac, @Ime, @Prezime, @Komitent, @Rabotno, @Data1, @Data2, @Data3)"
-                Report = ""
                 Report = "crResenieGONovo.rpt"
-                PrintSQL = ""
                 ' This reads the whole of dPrintSQL, which is why BrisiPrint runs first.
                 PrintSQL = "SELECT prtsPrintKluc, prtsBrojac, prtsTxt2, prtsTxt3, prtsTxt4, prtsBroj2, prtsData1, prtsData2, prtsData3 FROM dPrintSQL"
                 Komanda3.CommandText = UpitPrint
