@@ -67,7 +67,7 @@ Public Class frmVnesCasoviPoedinecno
         cmbVraboten.ValueMember = "vrabKluc"
         cmbVraboten.DataSource = dsVraboteni.Tables(0)
     End Sub
-    Private Sub cmbVraboteni_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbVraboten.KeyDown
+    Private Sub cmbVraboten_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmbVraboten.KeyDown
         ' This is set on every key press so the lookup form knows which combo box to fill.
         ComboBoxPrenos = cmbVraboten
         If e.KeyCode = Keys.F2 Then
@@ -87,7 +87,7 @@ Public Class frmVnesCasoviPoedinecno
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub cmbVraboteni_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbVraboten.TextChanged
+    Private Sub cmbVraboten_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbVraboten.TextChanged
         ' Suggest mode is turned off while the list is dropped down and restored once it closes.
         If cmbVraboten.DroppedDown = True Then
             cmbVraboten.AutoCompleteMode = AutoCompleteMode.None
@@ -449,9 +449,9 @@ Public Class frmVnesCasoviPoedinecno
     End Sub
     Private Sub PripremiPrint()
 
-        ' The local DataOd here holds the end date. DataTro starts on the day after it.
-        Dim DataOd As Date = txtDo.Value
-        Dim DataTro As Date = DateAdd(DateInterval.Day, 1, DataOd)
+        ' DataVrakanje, the day of return to work, starts on the day after the end date.
+        Dim DataDo As Date = txtDo.Value
+        Dim DataVrakanje As Date = DateAdd(DateInterval.Day, 1, DataDo)
         VkupnoDenovi = 0
         RabotniDenovi = 0
         RabotniCasovi = 0
@@ -461,11 +461,11 @@ Public Class frmVnesCasoviPoedinecno
         BroiPraznici()
 
         Dim Rabotno As Integer = 0
-        If DataTro.DayOfWeek = DayOfWeek.Sunday Or DataTro.DayOfWeek = DayOfWeek.Saturday Then
-            ' DataTro is moved past Saturday and Sunday to the first weekday after the leave. For
-            ' example, a leave ending on Friday gives Monday. Holidays are not skipped.
-            While DataTro.DayOfWeek = DayOfWeek.Sunday Or DataTro.DayOfWeek = DayOfWeek.Saturday
-                DataTro = DateAdd(DateInterval.Day, 1, DataTro)
+        If DataVrakanje.DayOfWeek = DayOfWeek.Sunday Or DataVrakanje.DayOfWeek = DayOfWeek.Saturday Then
+            ' DataVrakanje is moved past Saturday and Sunday to the first weekday after the leave.
+            ' For example, a leave ending on Friday gives Monday. Holidays are not skipped.
+            While DataVrakanje.DayOfWeek = DayOfWeek.Sunday Or DataVrakanje.DayOfWeek = DayOfWeek.Saturday
+                DataVrakanje = DateAdd(DateInterval.Day, 1, DataVrakanje)
             End While
         End If
 
@@ -480,7 +480,7 @@ Public Class frmVnesCasoviPoedinecno
         Dim Reader As SqlDataReader
         Dim PomIme As String
         Dim PomPrezime As String
-        Dim PomKomitent As String
+        Dim PomRabPozicija As String
         Konekcija.ConnectionString = KonekcijaGlavna
         Tabela = "dVraboteni"
         ' The employee is joined with dRabPozicija, so an employee whose position has no matching
@@ -502,33 +502,33 @@ Public Class frmVnesCasoviPoedinecno
             While Reader.Read
                 PomIme = Reader.GetValue(1)
                 PomPrezime = Reader.GetValue(2)
-                PomKomitent = Reader.GetValue(5)
-                Dim Konekcija3 As New SqlConnection
-                Dim Komanda3 As New SqlCommand
-                Konekcija3.ConnectionString = KonekcijaGlavna
+                PomRabPozicija = Reader.GetValue(5)
+                Dim KonekcijaPrint As New SqlConnection
+                Dim KomandaPrint As New SqlCommand
+                KonekcijaPrint.ConnectionString = KonekcijaGlavna
                 Dim UpitPrint As String
                 ' prtsPrintKluc is always '2', and Brojac numbers the rows from 1.
                 UpitPrint = "INSERT INTO dPrintSQL(prtsPrintKluc, prtsBrojac, prtsTxt2, prtsTxt3, prtsTxt4, prtsBroj2, prtsData1, prtsData2, prtsData3)" _
-                 + " values ('2', @Brojac, @Ime, @Prezime, @Komitent, @Rabotno, @Data1, @Data2, @Data3)"
+                 + " values ('2', @Brojac, @Ime, @Prezime, @RabPozicija, @Rabotno, @Data1, @Data2, @Data3)"
                 Report = "crResenieGONovo.rpt"
                 ' This reads the whole of dPrintSQL, which is why BrisiPrint runs first.
                 PrintSQL = "SELECT prtsPrintKluc, prtsBrojac, prtsTxt2, prtsTxt3, prtsTxt4, prtsBroj2, prtsData1, prtsData2, prtsData3 FROM dPrintSQL"
-                Komanda3.CommandText = UpitPrint
-                Komanda3.Connection = Konekcija3
-                Konekcija3.Open()
-                Komanda3 = New SqlCommand(UpitPrint, Konekcija3)
-                Komanda3.Parameters.AddWithValue("@Brojac", CStr(Brojac))
-                Komanda3.Parameters.AddWithValue("@Ime", PomIme)
-                Komanda3.Parameters.AddWithValue("@Prezime", PomPrezime)
-                Komanda3.Parameters.AddWithValue("@Komitent", PomKomitent)
-                Komanda3.Parameters.AddWithValue("@Rabotno", CStr(Rabotno))
+                KomandaPrint.CommandText = UpitPrint
+                KomandaPrint.Connection = KonekcijaPrint
+                KonekcijaPrint.Open()
+                KomandaPrint = New SqlCommand(UpitPrint, KonekcijaPrint)
+                KomandaPrint.Parameters.AddWithValue("@Brojac", CStr(Brojac))
+                KomandaPrint.Parameters.AddWithValue("@Ime", PomIme)
+                KomandaPrint.Parameters.AddWithValue("@Prezime", PomPrezime)
+                KomandaPrint.Parameters.AddWithValue("@RabPozicija", PomRabPozicija)
+                KomandaPrint.Parameters.AddWithValue("@Rabotno", CStr(Rabotno))
                 ' Dates for the report are formatted MM-dd-yyyy, unlike the MM/dd/yyyy used for
                 ' dKarnetka.
-                Komanda3.Parameters.AddWithValue("@Data1", Format(txtOd.Value, "MM-dd-yyyy"))
-                Komanda3.Parameters.AddWithValue("@Data2", Format(txtDo.Value, "MM-dd-yyyy"))
-                Komanda3.Parameters.AddWithValue("@Data3", Format(DataTro, "MM-dd-yyyy"))
-                Komanda3.ExecuteNonQuery()
-                Konekcija3.Close()
+                KomandaPrint.Parameters.AddWithValue("@Data1", Format(txtOd.Value, "MM-dd-yyyy"))
+                KomandaPrint.Parameters.AddWithValue("@Data2", Format(txtDo.Value, "MM-dd-yyyy"))
+                KomandaPrint.Parameters.AddWithValue("@Data3", Format(DataVrakanje, "MM-dd-yyyy"))
+                KomandaPrint.ExecuteNonQuery()
+                KonekcijaPrint.Close()
                 Brojac = Brojac + 1
             End While
         End If
