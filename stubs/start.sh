@@ -5,7 +5,12 @@ set -e
 cd "$(dirname "$0")/.."
 BAZA=dortenex
 PORT=1433
-pg_ctlcluster 15 main start >/dev/null 2>&1 || true
+read -r PGVER PGCLUSTER PGPORT PGSTATUS _ PGDATA _ <<<"$(pg_lsclusters -h | head -1)"
+if [ "$PGSTATUS" != online ]; then
+  # a server that was stopped without shutting down (a saved machine image) leaves locks that stop a new start
+  rm -f /var/run/postgresql/.s.PGSQL.$PGPORT.lock "$PGDATA/postmaster.pid"
+  pg_ctlcluster $PGVER $PGCLUSTER start
+fi
 pkill -f TdsServer.dll || true
 runuser -u postgres -- psql -q -c "CREATE ROLE \"$(whoami)\" SUPERUSER LOGIN" 2>/dev/null || true
 dropdb --if-exists $BAZA -h /var/run/postgresql
