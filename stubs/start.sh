@@ -5,10 +5,11 @@ set -e
 cd "$(dirname "$0")/.."
 BAZA=dortenex
 PORT=1433
-read -r PGVER PGCLUSTER PGPORT PGSTATUS _ PGDATA _ <<<"$(pg_lsclusters -h | head -1)"
+read -r PGVER PGCLUSTER PGPORT PGSTATUS _ <<<"$(pg_lsclusters -h | head -1)"
 if [ "$PGSTATUS" != online ]; then
-  # a server that was stopped without shutting down (a saved machine image) leaves locks that stop a new start
-  rm -f /var/run/postgresql/.s.PGSQL.$PGPORT.lock "$PGDATA/postmaster.pid"
+  # a server that was stopped without shutting down (a saved machine image) leaves a socket lock that stops
+  # a new start; pg_ctlcluster clears its stale pid file itself
+  rm -f /var/run/postgresql/.s.PGSQL.$PGPORT.lock
   pg_ctlcluster $PGVER $PGCLUSTER start
 fi
 pkill -f TdsServer.dll || true
